@@ -90,6 +90,18 @@ Namespace My
                 Me("Filter") = value
             End Set
         End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property Servers() As String
+            Get
+                Return CType(Me("Servers"),String)
+            End Get
+            Set
+                Me("Servers") = value
+            End Set
+        End Property
     End Class
 End Namespace
 
